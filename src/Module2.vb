@@ -808,7 +808,7 @@ Module Module2
             ' One more row than the other layout, for a second total line.
             rstgetu = 1 + vertC + 2 + 1 + ydimsA
             ReDim stTable.Rows(rstgetu)
-            ReDim stTable.Columns(5)
+            ReDim stTable.Columns(4)
             ReDim stTable.TopMdsPst(4)
             ReDim stTable.CntnsPst(vertC, 4)
             ReDim stTable.BtmSum1Pst(1)
