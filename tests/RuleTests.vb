@@ -35,10 +35,10 @@ Public Class RuleTests
     ''' of range.
     ''' </summary>
     <Theory>
-    <InlineData(1, 2, 41.93, "12.35×6.79÷2", 66.93)>
-    <InlineData(0, 6, 83.816994, Nothing, 133.826994)>
-    <InlineData(0, 9, 84.0, Nothing, 134.0)>
-    Public Sub TableValuesAreWorkedFromTheShownLengths(ByVal iType As Integer, ByVal iDecimals As Integer, ByVal dSquar As Double, ByVal sCalcul As String, ByVal dSum As Double)
+    <InlineData(1, 2, 41.93, "12.35×6.79÷2", 66.93, 33.47)>
+    <InlineData(0, 6, 83.816994, Nothing, 133.826994, 66.913497)>
+    <InlineData(0, 9, 84.0, Nothing, 134.0, 67.0)>
+    Public Sub TableValuesAreWorkedFromTheShownLengths(ByVal iType As Integer, ByVal iDecimals As Integer, ByVal dSquar As Double, ByVal sCalcul As String, ByVal dSum As Double, ByVal dSum2 As Double)
         ReDim stTriAngle(1)
         stTriAngle(0).BaseLng = 12346.4
         stTriAngle(0).height = 6789.2
@@ -54,7 +54,7 @@ Public Class RuleTests
         Assert.Equal(dSquar, stTriOutput(0).Squar)
         Assert.Equal(sCalcul, stTriOutput(0).Calcul)
         Assert.Equal(dSum, SqrSumOutPut)
-        Assert.Equal(Math.Round(dSum / 2, If(iDecimals > 6, 0, iDecimals), MidpointRounding.AwayFromZero), SqrSumOutPut2)
+        Assert.Equal(dSum2, SqrSumOutPut2)
     End Sub
 
     ''' <summary>
