@@ -43,7 +43,7 @@ Public Class Form1
                 dHp1Y = Val(s(2))
             ElseIf sLine.StartsWith("lg") Then
                 iGroup = Convert.ToInt32(s(0).Substring(2), 16)
-            ElseIf sLine.StartsWith("cn") Then
+            ElseIf sLine.StartsWith("cn") AndAlso IsNumeric(s(0).Substring(2)) Then
                 iTxtType = CInt(s(0).Substring(2))
             End If
         Next

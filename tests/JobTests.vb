@@ -102,7 +102,7 @@ Public Class JobTests
     <Fact>
     Public Sub FailedSplitSaysSo()
         ' 辺が交差する五角形
-        File.WriteAllLines("JWC_TEMP.TXT", File.ReadAllLines("JWC_TEMP.TXT").Take(8).Concat({
+        File.WriteAllLines("JWC_TEMP.TXT", File.ReadAllLines("JWC_TEMP.TXT").TakeWhile(Function(sLine) Not sLine.StartsWith(" ")).Concat({
             " 0 0 20000 0", " 20000 0 0 10000", " 0 10000 20000 10000", " 20000 10000 10000 20000", " 10000 20000 0 0"}))
         Start()
         Answer.Shown.Clear()
