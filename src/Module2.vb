@@ -449,7 +449,10 @@ Module Module2
                     End If
 
                     vertC = UBound(stStrtPoly)
-                    ' Each try starts from a copy, so stStrtPoly is left unchanged in this mode.
+                    ' Each try starts from a copy, so stStrtPoly is left unchanged in this mode, and
+                    ' from empty triangles: a try that cuts off a vertex lying on a straight edge
+                    ' fills one slot fewer, and must not keep an earlier try's triangle there.
+                    ReDim stTriAngle(LineNum)
                     ReDim stPolyLine(vertC)
                     If vertC > 2 Then
                         For idx = 0 To vertC

@@ -23,6 +23,12 @@ Module Answer
         AnswerTimer.Start()
     End Sub
 
+    ''' <summary>Drops the answers that no dialog took, so that they act on no later test's dialog.</summary>
+    Public Sub Forget()
+        answers.Clear()
+        AnswerTimer.Stop()
+    End Sub
+
     Private Sub AnswerTimer_Tick(sender As Object, e As EventArgs) Handles AnswerTimer.Tick
         For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
             If dialog.Modal And Not answered.Contains(dialog) And answers.Count > 0 Then

@@ -20,6 +20,7 @@ Public Class JobTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Answer.Forget()
         frm.Close()
         Environment.CurrentDirectory = Path.GetTempPath()
         Directory.Delete(sFolder, True)
@@ -28,6 +29,11 @@ Public Class JobTests
     Private Sub Start()
         frm = My.MyProject.Forms.Form1
         frm.Show()
+    End Sub
+
+    ''' <summary>Keeps the sample's header and puts sLines in place of its selected lines.</summary>
+    Private Shared Sub SelectLines(ByVal ParamArray sLines() As String)
+        File.WriteAllLines("JWC_TEMP.TXT", File.ReadAllLines("JWC_TEMP.TXT").TakeWhile(Function(sLine) Not sLine.StartsWith(" ")).Concat(sLines))
     End Sub
 
     Private Function Run(ByVal iMode As Integer, ByVal iType As Integer, ByVal iDecimals As Integer, ByVal sTitle As String) As String()
@@ -99,11 +105,30 @@ Public Class JobTests
         Assert.Equal(dPolygonArea, DrawnArea(sLines), 0)
     End Sub
 
+    ''' <summary>
+    ''' A strip 20 m × 0.5 m whose long edges each hold a vertex 1 mm from a corner. A try that keeps
+    ''' such a vertex has a cut under 1 mm and is tried again, so the split comes from a try that
+    ''' cuts the vertex away as a triangle without area, and has fewer than four triangles.
+    ''' </summary>
+    <Fact>
+    Public Sub RandomModeCutsAwayAVertexOnAStraightEdge()
+        SelectLines(" 0 0 1 0", " 1 0 20000 0", " 20000 0 20000 500", " 20000 500 19999 500", " 19999 500 0 500", " 0 500 0 0")
+        Start()
+        Answer.Shown.Clear()
+        ' 失敗したときのメッセージに答える
+        Answer.Click("OK")
+
+        Dim sLines() As String = Run(3, 0, 2, "")
+
+        Assert.Empty(Answer.Shown)
+        Assert.InRange(stTriAngle.Length, 2, 3)
+        Assert.Equal(10000000.0, DrawnArea(sLines), 0)
+    End Sub
+
     <Fact>
     Public Sub FailedSplitSaysSo()
         ' 辺が交差する五角形
-        File.WriteAllLines("JWC_TEMP.TXT", File.ReadAllLines("JWC_TEMP.TXT").TakeWhile(Function(sLine) Not sLine.StartsWith(" ")).Concat({
-            " 0 0 20000 0", " 20000 0 0 10000", " 0 10000 20000 10000", " 20000 10000 10000 20000", " 10000 20000 0 0"}))
+        SelectLines(" 0 0 20000 0", " 20000 0 0 10000", " 0 10000 20000 10000", " 20000 10000 10000 20000", " 10000 20000 0 0")
         Start()
         Answer.Shown.Clear()
         Answer.Click("OK")
