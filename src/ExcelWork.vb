@@ -620,21 +620,21 @@ Public Class ExcelWork
         '名前を付けて保存ダイアログ
         If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
             exBook.SaveAs(Form1.SaveFileDialog1.FileName)
-        ElseIf Form1.SaveFileDialog1.ShowDialog() = DialogResult.No Then
-
-            If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-                exBook.SaveAs(Form1.SaveFileDialog1.FileName)
-            End If
-
-
+        ElseIf Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+            ' A cancelled dialog is shown once more, and a file chosen there is saved.
+            exBook.SaveAs(Form1.SaveFileDialog1.FileName)
         Else
             MessageBox.Show("データは保存されませんでした。", "注意")
 
         End If
 
 ' This is reached both after the dialog and through On Error after any failure in the save step.
-' Either way the workbook is closed without saving and Excel is quit.
+' A failure is told to the user. Either way the workbook is then closed without saving and Excel
+' is quit.
 Err0:
+        If Err.Number <> 0 Then
+            MessageBox.Show("データは保存されませんでした。" + vbCrLf + Err.Description, "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
         exBook.Close(False)
         ReleaseComObject(exBook)
         ReleaseComObject(exBooks)

@@ -33,10 +33,13 @@ Module Answer
         For Each dialog As Form In Application.OpenForms.Cast(Of Form).ToList()
             If dialog.Modal And Not answered.Contains(dialog) And answers.Count > 0 Then
                 answered.Add(dialog)
+                ' A closed dialog may be shown again, as the save dialog is after a cancel.
+                AddHandler dialog.VisibleChanged, Sub() answered.Remove(dialog)
                 ' The message that the user reads; Mono's message box paints it instead of a Label.
                 Dim message = dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 Shown.Add(dialog.Text & ":" & If(message Is Nothing, "", CStr(message.GetValue(dialog))))
-                answers.Dequeue()(dialog)
+                ' Acts after this tick, so that a dialog that the answer opens can be answered too.
+                dialog.BeginInvoke(answers.Dequeue(), dialog)
             End If
         Next
         If answers.Count = 0 Then AnswerTimer.Stop()

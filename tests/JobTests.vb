@@ -28,6 +28,8 @@ Public Class JobTests
 
     Private Sub Start()
         frm = My.MyProject.Forms.Form1
+        ' Mono's dialog opens in the folder it last saved to, which an earlier test has deleted.
+        frm.SaveFileDialog1.InitialDirectory = sFolder
         frm.Show()
     End Sub
 
@@ -162,6 +164,42 @@ Public Class JobTests
         Assert.Equal(SqrSumOutPut, Cell(sheet, 6, 5).Value)
         Assert.Equal("0.00", Cell(sheet, 3, 2).NumberFormatLocal)
         Assert.Equal("0.000", Cell(sheet, 3, 5).NumberFormatLocal)
+    End Sub
+
+    <Fact>
+    Public Sub ExcelNewSavesWhereTheDialogShownAgainAfterACancelSays()
+        Start()
+        Run(0, 1, 3, "")
+        Answer.Click("OK")
+        Answer.Click("Cancel")
+        Answer.SaveAs(Path.Combine(sFolder, "hyou.xlsx"))
+        ' 保存されなかったときの注意に答える
+        Answer.Click("OK")
+
+        frm.ButtonExcelNew.PerformClick()
+
+        Assert.True(File.Exists(Path.Combine(sFolder, "hyou.xlsx")))
+    End Sub
+
+    <Fact>
+    Public Sub ExcelNewSaysSoWhenTheBookCannotBeSaved()
+        Dim sBook As String = Path.Combine(sFolder, "hyou.xlsx")
+        File.WriteAllText(sBook, "")
+        Start()
+        Run(0, 1, 3, "")
+        Answer.Shown.Clear()
+        Answer.Click("OK")
+        Answer.SaveAs(sBook)
+        ' 上書きの確認と、保存できなかった知らせに答える
+        Answer.Click("OK")
+        Answer.Click("OK")
+
+        ' 開いたままのファイルには書けない
+        Using New FileStream(sBook, FileMode.Open, FileAccess.Read, FileShare.None)
+            frm.ButtonExcelNew.PerformClick()
+        End Using
+
+        Assert.StartsWith("エラー:データは保存されませんでした。", Answer.Shown.Last())
     End Sub
 
     ''' <summary>A saved workbook with the one sheet Sheet1.</summary>
