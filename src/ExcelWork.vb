@@ -55,7 +55,7 @@ Public Class ExcelWork
         '抽出した座標の数字格納
         Dim iTotalNumY As Integer
         sTopCell = TopCellName
-        '文字列を空白にすればシートの起動だけ行える
+        ' An empty string writes nothing; the Else at the end closes the workbook and quits Excel.
         If sTopCell <> "" Then
             '左2文字を抽出
             sL2 = Left(sTopCell, 2)
@@ -125,7 +125,7 @@ Public Class ExcelWork
 
                 If exSheet1.Name = SheetName Then
                     'シート名が指定シート名と同じかどうか判定
-                    exCells = CType(exSheets(SheetName), Microsoft.Office.Interop.Excel.Worksheet).Cells
+                    exCells = exSheet1.Cells
                     ' Excel cells are 1-based and every later reference adds 1 or more, so the
                     ' parsed column and row become zero-based offsets here. For "C5", iPos goes
                     ' from 3 to 2 and 1 + iPos is column C again; iTotalNumY goes from 5 to 4 and
@@ -270,6 +270,7 @@ Public Class ExcelWork
                     dimenData = 3
                     exBook.Save()
                 End If
+                ReleaseComObject(exSheet1)
             Next
             '指定したシートがない場合追加
             If dimenData <> 3 Then
@@ -429,6 +430,14 @@ Public Class ExcelWork
                 exApp.Quit()
                 ReleaseComObject(exApp)
             End If
+        Else
+            ' Nothing is written, so the workbook is closed unsaved and Excel is quit.
+            ReleaseComObject(exSheets)
+            exBook.Close(False)
+            ReleaseComObject(exBook)
+            ReleaseComObject(exBooks)
+            exApp.Quit()
+            ReleaseComObject(exApp)
         End If
     End Sub
 
