@@ -63,17 +63,14 @@ Module Module2
     ''' </summary>
     Public Sub SansyaCalc(ByVal stStrtPoly As Point(), ByRef flg As Integer, ByRef MaxNum As Integer, ByVal m As Integer, ByVal TtlSubSqr As Double, ByVal RndmMode As Integer)
         Dim idx, idx2, idx3, vertC, num, cnt As Integer
-        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, mdpntX, mdpntY, strdble, MinDble As Double
+        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, strdble, MinDble As Double
         Dim Cld1 As Double
-        Dim baseC1, baseC2, baseLengA, baseLengB As Double
+        Dim baseC1 As Double
         Dim lsthairetsu As List(Of Integer) = New List(Of Integer)
         Dim stPoly As Point()
         Dim stTrgl As Point()
-        Dim stCal As Point()
         Dim RndmAryD As Integer()
         Dim dblKeisan As Double
-
-        Dim strt As Point(), centerPnt(2) As Point
         Dim idxKaisu As Integer
 
         'preshapeの頂点数を取得(0開始)
@@ -178,9 +175,6 @@ Module Module2
                 baseY2 = stStrtPoly(0).ptY
                 baseX3 = stStrtPoly(1).ptX
                 baseY3 = stStrtPoly(1).ptY
-                '三角形の重心点
-                mdpntX = (baseX1 + baseX2 + baseX3) / 3
-                mdpntY = (baseY1 + baseY2 + baseY3) / 3
                 stTrgl(0).ptX = baseX1
                 stTrgl(0).ptY = baseY1
                 stTrgl(1).ptX = baseX2
@@ -289,8 +283,6 @@ Module Module2
                 baseY2 = stStrtPoly(MaxNum).ptY
                 baseX3 = stStrtPoly(MaxNum + 1).ptX
                 baseY3 = stStrtPoly(MaxNum + 1).ptY
-                mdpntX = (baseX1 + baseX2 + baseX3) / 3
-                mdpntY = (baseY1 + baseY2 + baseY3) / 3
                 stTrgl(0).ptX = baseX1
                 stTrgl(0).ptY = baseY1
                 stTrgl(1).ptX = baseX2
@@ -342,13 +334,10 @@ Module Module2
     ''' total against TtlSqr. The vertices are written to sFilePathD2 first.
     ''' </summary>
     Public Sub SansyaMain()
-        Dim idx, idx2, idx3, vertC, tgl, rstdbl, LineNum, rstgetu, ttlsqr4 As Integer
+        Dim idx, idx2, idx3, vertC, rstdbl, LineNum, rstgetu As Integer
         Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, baseC1, rst1, cnt As Double
-        Dim basex4, basey4 As Double
         Dim basePolyLine() As Point, stPolyLine() As Point
-        Dim lsthairetsu As List(Of Integer) = New List(Of Integer)
-        Dim lstPoint As List(Of Point) = New List(Of Point)
-        Dim stTrgl As Point(), BasePoints(2) As Point
+        Dim BasePoints(2) As Point
         Dim dti1 As Double
         Dim flgTriangle As Integer
         Dim idxTry, iSikii As Integer
@@ -366,7 +355,6 @@ Module Module2
 
         '元図形の面積
         TtlSqr = AreaCal(stStrtPoly)
-        ReDim stTrgl(2)
 
         vertC = UBound(stStrtPoly)
         If vertC > 2 Then
@@ -380,7 +368,6 @@ Module Module2
                     cnt = AreaCal(stStrtPoly)
                     vertC = UBound(stStrtPoly)
                     rst1 = 1
-                    lsthairetsu.Clear()
                     If vertC > 2 Then
                         ' rst1 is a Double. For the ByRef Integer flg, VB passes a converted copy
                         ' and writes it back after the call.
@@ -582,9 +569,9 @@ Module Module2
     ''' BaseLng. The area is fixed, so the shortest height goes with the longest base.
     ''' </summary>
     Public Sub AxisMake()
-        Dim idx, idx2, vertC, rstgetu As Integer
-        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, tmptX1, tmptY1, tmptX2, tmptY2, tmptX3, tmptY3 As Double
-        Dim strdbl1, strdbl2, strdblA, strdblB, strdblC, strdblD, strdblE, strdblF, strdblG, baseC1 As Double
+        Dim idx, vertC As Integer
+        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, tmptX1, tmptY1, tmptX3, tmptY3 As Double
+        Dim strdbl1, strdbl2, strdblA, strdblB, strdblC, strdblD As Double
 
         vertC = UBound(stTriAngle)
         For idx = 0 To vertC
