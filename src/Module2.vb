@@ -63,10 +63,10 @@ Module Module2
     ''' </summary>
     Public Sub SansyaCalc(ByVal stStrtPoly As Point(), ByRef flg As Integer, ByRef MaxNum As Integer, ByVal m As Integer, ByVal TtlSubSqr As Double, ByVal RndmMode As Integer)
         Dim idx, idx2, idx3, vertC, num, cnt As Integer
-        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, strdble, MinDble As Double
-        Dim Cld1 As Double
+        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, MinDble, MaxDble As Double
+        Dim RestSqr As Double
         Dim baseC1 As Double
-        Dim lsthairetsu As List(Of Integer) = New List(Of Integer)
+        Dim lstTried As List(Of Integer) = New List(Of Integer)
         Dim stPoly As Point()
         Dim stTrgl As Point()
         Dim RndmAryD As Integer()
@@ -79,7 +79,7 @@ Module Module2
         flg = 1
 
         idxKaisu = 0
-        lsthairetsu.Clear()
+        lstTried.Clear()
         ReDim RndmAryD(0)
         ' With vertC = -1, RndmAryD stays a single 0.
         If RndmMode = 1 Then
@@ -94,20 +94,20 @@ Module Module2
             End If
         End If
 
-        ' Each pass tries one vertex not yet in lsthairetsu, so at most vertC + 1 passes are made.
+        ' Each pass tries one vertex not yet in lstTried, so at most vertC + 1 passes are made.
         ' On return flg is 0 only if a triangle was stored in stTriAngle(m), and MaxNum then holds
         ' its apex index.
         Do Until flg = 0 Or idxKaisu > vertC
             flg = 0
             If RndmMode = 0 Then
                 '昇順でフラグ指定
-                MinDble = 0
-                strdble = 1000000
+                MaxDble = 0
+                MinDble = 1000000
                 ' iKaisekiMode 0 prefers the vertex farthest from the origin, 1 the vertex
                 ' starting the longest edge, and 2 the one starting the shortest edge. Only
                 ' vertices not tried yet count.
                 For idx = 0 To vertC
-                    If Not lsthairetsu.Contains(idx) Then
+                    If Not lstTried.Contains(idx) Then
                         If idx <> vertC Then
                             baseX1 = stStrtPoly(idx).ptX
                             baseY1 = stStrtPoly(idx).ptY
@@ -122,20 +122,20 @@ Module Module2
                         '頂角選択の方法により場合分け数値で指定
                         If iKaisekiMode = 0 Then
                             dblKeisan = Math.Sqrt(baseX1 ^ 2 + baseY1 ^ 2)
-                            If MinDble < dblKeisan Then
-                                MinDble = dblKeisan
+                            If MaxDble < dblKeisan Then
+                                MaxDble = dblKeisan
                                 MaxNum = idx
                             End If
                         ElseIf iKaisekiMode = 1 Then
                             dblKeisan = Math.Sqrt((baseX2 - baseX1) ^ 2 + (baseY2 - baseY1) ^ 2)
-                            If MinDble < dblKeisan Then
-                                MinDble = dblKeisan
+                            If MaxDble < dblKeisan Then
+                                MaxDble = dblKeisan
                                 MaxNum = idx
                             End If
                         ElseIf iKaisekiMode = 2 Then
                             dblKeisan = Math.Sqrt((baseX2 - baseX1) ^ 2 + (baseY2 - baseY1) ^ 2)
-                            If strdble > dblKeisan Then
-                                strdble = dblKeisan
+                            If MinDble > dblKeisan Then
+                                MinDble = dblKeisan
                                 MaxNum = idx
                             End If
                         End If
@@ -144,7 +144,7 @@ Module Module2
             ElseIf RndmMode = 1 Then
                 ' Takes the first vertex in the shuffled order that has not been tried yet.
                 For Each num In RndmAryD
-                    If Not (lsthairetsu.Contains(num)) Then
+                    If Not (lstTried.Contains(num)) Then
                         MaxNum = num
                         Exit For
                     End If
@@ -152,7 +152,7 @@ Module Module2
             End If
 
             ' Recorded before the checks, so a rejected vertex is not picked again in this call.
-            lsthairetsu.Add(MaxNum)
+            lstTried.Add(MaxNum)
             '最隅は点配列位置の配列をから削除
             idx2 = 0
             ' The polygon without the candidate vertex, whose area is used in the test below.
@@ -164,7 +164,7 @@ Module Module2
                 End If
             Next idx
             ReDim Preserve stPoly(idx2 - 1)
-            Cld1 = Math.Abs(AreaCal(stPoly))
+            RestSqr = Math.Abs(AreaCal(stPoly))
 
             ' Vertices 0 and vertC take a neighbour from across the end of the array.
             If MaxNum = 0 Then
@@ -188,7 +188,7 @@ Module Module2
                 ' reflex corner adds area instead. With TtlSubSqr = 100 and a triangle of 6, an
                 ' accepted cut leaves 94, while 106 gives a gap of 12 and is rejected. The
                 ' tolerance is 0.1.
-                If Math.Abs(Cld1 - (TtlSubSqr - baseC1)) < 0.1 Then
+                If Math.Abs(RestSqr - (TtlSubSqr - baseC1)) < 0.1 Then
                     Calculation2D.LineBoundary(2)
                     MyCal.BoundX1(0) = baseX1
                     MyCal.BoundY1(0) = baseY1
@@ -241,7 +241,7 @@ Module Module2
                 stTrgl(2).ptX = baseX3
                 stTrgl(2).ptY = baseY3
                 baseC1 = AreaCal(stTrgl)
-                If Math.Abs(Cld1 - (TtlSubSqr - baseC1)) < 0.1 Then
+                If Math.Abs(RestSqr - (TtlSubSqr - baseC1)) < 0.1 Then
                     Calculation2D.LineBoundary(2)
                     MyCal.BoundX1(0) = baseX1
                     MyCal.BoundY1(0) = baseY1
@@ -290,7 +290,7 @@ Module Module2
                 stTrgl(2).ptX = baseX3
                 stTrgl(2).ptY = baseY3
                 baseC1 = AreaCal(stTrgl)
-                If Math.Abs(Cld1 - (TtlSubSqr - baseC1)) < 0.1 Then
+                If Math.Abs(RestSqr - (TtlSubSqr - baseC1)) < 0.1 Then
                     Calculation2D.LineBoundary(2)
                     MyCal.BoundX1(0) = baseX1
                     MyCal.BoundY1(0) = baseY1
@@ -334,8 +334,8 @@ Module Module2
     ''' total against TtlSqr. The vertices are written to sFilePathD2 first.
     ''' </summary>
     Public Sub SansyaMain()
-        Dim idx, idx2, idx3, vertC, rstdbl, LineNum, rstgetu As Integer
-        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, baseC1, rst1, cnt As Double
+        Dim idx, idx2, idx3, vertC, MinDst, LineNum, rstgetu As Integer
+        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, baseC1, rst1, SubSqr As Double
         Dim basePolyLine() As Point, stPolyLine() As Point
         Dim BasePoints(2) As Point
         Dim dti1 As Double
@@ -365,13 +365,13 @@ Module Module2
             '目標面積と算出面積の差が1の絶対値以下
             If iKaisekiMode = 0 Or iKaisekiMode = 1 Or iKaisekiMode = 2 Then
                 For idx = 0 To LineNum
-                    cnt = AreaCal(stStrtPoly)
+                    SubSqr = AreaCal(stStrtPoly)
                     vertC = UBound(stStrtPoly)
                     rst1 = 1
                     If vertC > 2 Then
                         ' rst1 is a Double. For the ByRef Integer flg, VB passes a converted copy
                         ' and writes it back after the call.
-                        SansyaCalc(stStrtPoly, rst1, rstgetu, idx, cnt, 0)
+                        SansyaCalc(stStrtPoly, rst1, rstgetu, idx, SubSqr, 0)
                         If rst1 = 0 Then
                             ReDim basePolyLine(vertC - 1)
                             idx2 = 0
@@ -449,10 +449,10 @@ Module Module2
                             stPolyLine(idx).ptY = baseY1
                         Next idx
                     End If
-                    rstdbl = 1000000
+                    MinDst = 1000000
                     For idx2 = 0 To LineNum
                         '本算出
-                        cnt = AreaCal(stPolyLine)
+                        SubSqr = AreaCal(stPolyLine)
                         vertC = UBound(stPolyLine)
                         rst1 = 1
                         If vertC > 2 Then
@@ -460,7 +460,7 @@ Module Module2
                             ' until one succeeds.
                             For idx3 = 0 To 20
                                 If rst1 = 1 Then
-                                    SansyaCalc(stPolyLine, rst1, rstgetu, idx2, cnt, 1)
+                                    SansyaCalc(stPolyLine, rst1, rstgetu, idx2, SubSqr, 1)
                                 End If
                             Next idx3
                             If rst1 = 0 Then
@@ -486,10 +486,10 @@ Module Module2
                                     idx2 -= 1
                                 Else
                                     '最も短い長さを記録
-                                    If rstdbl > dti1 Then
-                                        ' rstdbl is an Integer, so the kept minimum is dti1
+                                    If MinDst > dti1 Then
+                                        ' MinDst is an Integer, so the kept minimum is dti1
                                         ' rounded to a whole number.
-                                        rstdbl = dti1
+                                        MinDst = dti1
                                     End If
                                 End If
                             End If
@@ -501,7 +501,7 @@ Module Module2
                         End If
                     Next idx2
 
-                    If iSikii < rstdbl Then
+                    If iSikii < MinDst Then
                         '位置が確定しており、かつ三角形が多角形に的確に配置されている場合
                         If stTriAngle IsNot Nothing Then
                             baseC1 = 0
@@ -570,8 +570,8 @@ Module Module2
     ''' </summary>
     Public Sub AxisMake()
         Dim idx, vertC As Integer
-        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, tmptX1, tmptY1, tmptX3, tmptY3 As Double
-        Dim strdbl1, strdbl2, strdblA, strdblB, strdblC, strdblD As Double
+        Dim baseX1, baseY1, baseX2, baseY2, baseX3, baseY3, tmptX1, tmptY1, AxisX, AxisY As Double
+        Dim HeightSq, BaseSq, strdblA, strdblB, strdblC, strdblD As Double
 
         vertC = UBound(stTriAngle)
         For idx = 0 To vertC
@@ -605,10 +605,10 @@ Module Module2
                 End If
             End If
             ' Squared lengths are compared, and square roots are taken only when storing.
-            strdbl1 = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
-            strdbl2 = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
-            tmptX3 = tmptX1
-            tmptY3 = tmptY1
+            HeightSq = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
+            BaseSq = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
+            AxisX = tmptX1
+            AxisY = tmptY1
 
             ' The second candidate uses BasePntA as apex and TopPnt–BasePntB as base.
             baseX1 = stTriAngle(idx).BasePntA.ptX
@@ -639,11 +639,11 @@ Module Module2
             End If
 
             ' Strict less-than keeps the earlier apex on a tie.
-            If (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2 < strdbl1 Then
-                strdbl1 = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
-                strdbl2 = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
-                tmptX3 = tmptX1
-                tmptY3 = tmptY1
+            If (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2 < HeightSq Then
+                HeightSq = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
+                BaseSq = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
+                AxisX = tmptX1
+                AxisY = tmptY1
                 ' The triangle is rotated in stTriAngle so that TopPnt is the apex giving the
                 ' shorter height.
                 stTriAngle(idx).TopPnt.ptX = baseX1
@@ -682,11 +682,11 @@ Module Module2
                     tmptY1 = baseY3
                 End If
             End If
-            If (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2 < strdbl1 Then
-                strdbl1 = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
-                strdbl2 = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
-                tmptX3 = tmptX1
-                tmptY3 = tmptY1
+            If (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2 < HeightSq Then
+                HeightSq = (tmptX1 - baseX1) ^ 2 + (tmptY1 - baseY1) ^ 2
+                BaseSq = (baseY3 - baseY2) ^ 2 + (baseX3 - baseX2) ^ 2
+                AxisX = tmptX1
+                AxisY = tmptY1
                 stTriAngle(idx).TopPnt.ptX = baseX1
                 stTriAngle(idx).TopPnt.ptY = baseY1
                 stTriAngle(idx).BasePntA.ptX = baseX2
@@ -695,12 +695,12 @@ Module Module2
                 stTriAngle(idx).BasePntB.ptY = baseY3
             End If
 
-            stTriAngle(idx).Axis.ptX = tmptX3
-            stTriAngle(idx).Axis.ptY = tmptY3
+            stTriAngle(idx).Axis.ptX = AxisX
+            stTriAngle(idx).Axis.ptY = AxisY
             stTriAngle(idx).Focus.ptX = (stTriAngle(idx).TopPnt.ptX + stTriAngle(idx).BasePntA.ptX + stTriAngle(idx).BasePntB.ptX) / 3
             stTriAngle(idx).Focus.ptY = (stTriAngle(idx).TopPnt.ptY + stTriAngle(idx).BasePntA.ptY + stTriAngle(idx).BasePntB.ptY) / 3
-            stTriAngle(idx).height = Math.Sqrt(strdbl1)
-            stTriAngle(idx).BaseLng = Math.Sqrt(strdbl2)
+            stTriAngle(idx).height = Math.Sqrt(HeightSq)
+            stTriAngle(idx).BaseLng = Math.Sqrt(BaseSq)
         Next idx
     End Sub
     ''' <summary>
