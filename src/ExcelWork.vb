@@ -34,21 +34,21 @@ Public Class ExcelWork
         exBook = exBooks.Open(sPath)
         ' 全てのシートを取り出す 
         exSheets = exBook.Sheets
-        Dim dimenData As Integer = 0  'エクセルに書き込むか確認
+        Dim flgWrite As Integer = 0  'エクセルに書き込むか確認
         Dim iCnt As Integer
         'x座標の最左の文字
-        Dim sLine As String
+        Dim sCol1 As String
         'x-top
         Dim sTopCell As String
         'xを抽出
         Dim sL2 As String
         'yを抽出
         Dim sR1 As String
-        'xの桁数
-        Dim Digit As String
+        'セル名の文字数
+        Dim iLen As Integer
         'エクセルの文字用のリストを作成
 
-        Dim arr1 As String = "abcdefghijklmnopqrstuvwxyz"
+        Dim sAlphabet As String = "abcdefghijklmnopqrstuvwxyz"
         Dim iPos As Integer
         Dim iPos1 As Integer
         Dim iPos2 As Integer
@@ -67,31 +67,31 @@ Public Class ExcelWork
             'y座標が数字かを判定
             If Char.IsLetter(sR1) = False Then
                 ' 文字列の長さを求める
-                Digit = Len(sTopCell)
+                iLen = Len(sTopCell)
                 '最左のカラム1文字を抽出
-                sLine = Left(sL2, 1)
+                sCol1 = Left(sL2, 1)
                 'アルファベット一文字がリスト上の何番目か
-                iPos = InStr(1, arr1, sLine, CompareMethod.Text)
+                iPos = InStr(1, sAlphabet, sCol1, CompareMethod.Text)
                 'y座標数字をint型に
-                iTotalNumY = CInt(Right(sTopCell, Digit - 1))
-                dimenData = 1
+                iTotalNumY = CInt(Right(sTopCell, iLen - 1))
+                flgWrite = 1
 
             ElseIf Char.IsLetter(sR1) = True Then
                 ' 文字列の長さを求める
-                Digit = Len(sTopCell)
+                iLen = Len(sTopCell)
                 '最左のカラム1文字を抽出
-                sLine = Left(sL2, 1)
+                sCol1 = Left(sL2, 1)
                 'Y座標文字を取得
                 sR1 = Right(sL2, 1)
                 'アルファベット一文字がリスト上の何番目か
-                iPos1 = InStr(1, arr1, sLine, CompareMethod.Text)
+                iPos1 = InStr(1, sAlphabet, sCol1, CompareMethod.Text)
                 'アルファベット一文字がリスト上の何番目か
-                iPos2 = InStr(1, arr1, sR1, CompareMethod.Text)
+                iPos2 = InStr(1, sAlphabet, sR1, CompareMethod.Text)
                 ' xlist上の順番を計算(iPos)
                 iPos = iPos1 * 26 + iPos2
                 'y座標数字をint型に
-                iTotalNumY = CInt(Right(sTopCell, Digit - 2))
-                dimenData = 1
+                iTotalNumY = CInt(Right(sTopCell, iLen - 2))
+                flgWrite = 1
 
             End If
             'iTotalNumYから表の高さを引く
@@ -114,10 +114,10 @@ Public Class ExcelWork
                 End If
             End If
 
-            ' From here on dimenData is only a flag. A value of 3 means the named sheet was found
+            ' From here on flgWrite is only a flag. A value of 3 means the named sheet was found
             ' and written; anything else makes the code add the sheet and picks the cleanup branch
             ' for a new sheet.
-            dimenData = 0
+            flgWrite = 0
 
             ' Only an exact name match counts. When no sheet matches, this loop writes nothing and
             ' the block below adds the sheet.
@@ -236,7 +236,7 @@ Public Class ExcelWork
                         ' that the total falls on row 5. stTriOutput is read with the same index
                         ' and needs at least as many entries as stTriAngle.
                         For iCnt = 0 To UBound(Hairetsu.stTriAngle)
-                            .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iPos), .Cells(2 + iCnt + iTotalNumY, 1 + iPos)).Value = CInt(iCnt + 1)
+                            .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iPos), .Cells(2 + iCnt + iTotalNumY, 1 + iPos)).Value = iCnt + 1
                             ' Lengths are held in thousandths of the metre shown in the header, so
                             ' a BaseLng of 12345 is written as 12.345.
                             .Range(.Cells(2 + iCnt + iTotalNumY, 2 + iPos), .Cells(2 + iCnt + iTotalNumY, 2 + iPos)).Value = Hairetsu.stTriAngle(iCnt).BaseLng / 1000
@@ -267,20 +267,18 @@ Public Class ExcelWork
                     End With
                     ' Setting 3 here keeps the add-sheet block from running. It also tells cleanup
                     ' that exSheet was never assigned on this path.
-                    dimenData = 3
+                    flgWrite = 3
                     exBook.Save()
                 End If
                 ReleaseComObject(exSheet1)
             Next
             '指定したシートがない場合追加
-            If dimenData <> 3 Then
+            If flgWrite <> 3 Then
 
-                With exSheets
-                    ' Add inserts the new sheet before the active one. Excel throws if SheetName
-                    ' is not a valid, unused sheet name.
-                    exSheet = CType(exSheets.Add, Microsoft.Office.Interop.Excel.Worksheet)
-                    exSheet.Name = SheetName
-                End With
+                ' Add inserts the new sheet before the active one. Excel throws if SheetName is
+                ' not a valid, unused sheet name.
+                exSheet = exSheets.Add
+                exSheet.Name = SheetName
                 '指定するセルを宣言
                 exCells = exSheet.Cells
                 ' This is the same zero-based offset step as in the existing-sheet branch. The
@@ -372,7 +370,7 @@ Public Class ExcelWork
                     End If
                     '表の中身を作る
                     For iCnt = 0 To UBound(Hairetsu.stTriAngle)
-                        .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iPos), .Cells(2 + iCnt + iTotalNumY, 1 + iPos)).Value = CInt(iCnt + 1)
+                        .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iPos), .Cells(2 + iCnt + iTotalNumY, 1 + iPos)).Value = iCnt + 1
                         .Range(.Cells(2 + iCnt + iTotalNumY, 2 + iPos), .Cells(2 + iCnt + iTotalNumY, 2 + iPos)).Value = Hairetsu.stTriAngle(iCnt).BaseLng / 1000
                         .Range(.Cells(2 + iCnt + iTotalNumY, 3 + iPos), .Cells(2 + iCnt + iTotalNumY, 3 + iPos)).Value = Hairetsu.stTriAngle(iCnt).height / 1000
                         If Hairetsu.iHyouType = 1 Then
@@ -405,7 +403,7 @@ Public Class ExcelWork
                 exBook.Save()
             End If
             ' 後始末 
-            If dimenData = 3 Then
+            If flgWrite = 3 Then
                 '書き込み後の既存の場合
                 ReleaseComObject(exCells)
                 ReleaseComObject(exSheets)
@@ -591,7 +589,7 @@ Public Class ExcelWork
 
             '=========表の内容作成============
             For iCnt As Integer = 0 To UBound(Hairetsu.stTriAngle)
-                .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iTotalNumX), .Cells(2 + iCnt + iTotalNumY, 1 + iTotalNumX)).Value = CInt(iCnt + 1)
+                .Range(.Cells(2 + iCnt + iTotalNumY, 1 + iTotalNumX), .Cells(2 + iCnt + iTotalNumY, 1 + iTotalNumX)).Value = iCnt + 1
                 .Range(.Cells(2 + iCnt + iTotalNumY, 2 + iTotalNumX), .Cells(2 + iCnt + iTotalNumY, 2 + iTotalNumX)).Value = Hairetsu.stTriAngle(iCnt).BaseLng / 1000
                 .Range(.Cells(2 + iCnt + iTotalNumY, 3 + iTotalNumX), .Cells(2 + iCnt + iTotalNumY, 3 + iTotalNumX)).Value = Hairetsu.stTriAngle(iCnt).height / 1000
                 If Hairetsu.iHyouType = 1 Then
