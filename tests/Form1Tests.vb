@@ -2,11 +2,11 @@ Imports ClassLibraryThings
 Imports Microsoft.Office.Interop.Excel
 
 ''' <summary>
-''' The jobs, each through Form1 as the program starts it, on the sample that Jw_cad writes: a
-''' concave lot of six vertices, 212.5 ㎡, text type 3 (3 × 3.5 mm) at the scale 1/200, hp1 at
-''' (25000, 15000).
+''' What the program does, each through Form1 as the program starts it, on the sample that Jw_cad
+''' writes: a concave lot of six vertices, 212.5 ㎡, text type 3 (3 × 3.5 mm) at the scale 1/200,
+''' hp1 at (25000, 15000).
 ''' </summary>
-Public Class JobTests
+Public Class Form1Tests
     Implements IDisposable
 
     Private Const dPolygonArea As Double = 212500000.0
